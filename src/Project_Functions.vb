@@ -43,19 +43,20 @@ Module Project_Functions
             Try
 
                 Dim PEG As String = "User Id=" & DB_Settings.Item(2).ToString & " ;Password=" & DB_Settings.Item(3).ToString & "; Host=" & DB_Settings.Item(0).ToString & "; Port=" & DB_Settings.Item(1).ToString & "; Database=" & DB_Settings.Item(4).ToString & "; Persist Security Info=True; Character Set=utf8;"
-                Dim PEG_Connection As New MySqlConnection(PEG)
-                PEG_Connection.Open()
+                Using PEG_Connection As New MySqlConnection(PEG)
+                    PEG_Connection.Open()
 
-                Dim Temp_Res As Object
-                SQL_Adapter_Def.SelectCommand = New MySqlCommand("SELECT nr01 FROM a00 LIMIT 1", PEG_Connection)
-                Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
+                    Dim Temp_Res As Object
+                    SQL_Adapter_Def.SelectCommand = New MySqlCommand("SELECT nr01 FROM a00 LIMIT 1", PEG_Connection)
+                    Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
 
-                Table.Item(0) = PEG.ToString
+                    Table.Item(0) = PEG.ToString
 
-                SQL_Adapter_Def.SelectCommand = New MySqlCommand("SHOW TABLES LIKE 'p07'", PEG_Connection)
-                Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
+                    SQL_Adapter_Def.SelectCommand = New MySqlCommand("SHOW TABLES LIKE 'p07'", PEG_Connection)
+                    Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
 
-                Table.Item(3) = If(Temp_Res Is Nothing, "True", "False")
+                    Table.Item(3) = If(Temp_Res Is Nothing, "True", "False")
+                End Using
 
             Catch ex As Exception
                 DB1_Connection_Txt = ex.Message
@@ -64,23 +65,24 @@ Module Project_Functions
             Try
 
                 Dim PEG As String = "User Id=" & DB_Settings.Item(2).ToString & " ;Password=" & DB_Settings.Item(3).ToString & "; Host=" & DB_Settings.Item(0).ToString & "; Port=" & DB_Settings.Item(1).ToString & "; Database=" & DB_Settings.Item(5).ToString & "; Persist Security Info=True; Character Set=utf8;"
-                Dim PEG_Connection As New MySqlConnection(PEG)
+                Using PEG_Connection As New MySqlConnection(PEG)
 
-                Dim Query As String = ""
+                    Dim Query As String = ""
 
-                Select Case APP_NAME
-                    Case "ERP Manager", "Syndromes Automation", "B2B Connector"
-                        Query = "SELECT cur_ver FROM a0_ver WHERE nr01 = 1"
-                    Case "Serial Number Generator"
-                        Query = "SELECT nr01 FROM m0_apografh LIMIT 1"
-                End Select
+                    Select Case APP_NAME
+                        Case "ERP Manager", "Syndromes Automation", "B2B Connector"
+                            Query = "SELECT cur_ver FROM a0_ver WHERE nr01 = 1"
+                        Case "Serial Number Generator"
+                            Query = "SELECT nr01 FROM m0_apografh LIMIT 1"
+                    End Select
 
-                PEG_Connection.Open()
-                Dim Temp_Res As Object
-                SQL_Adapter_Def.SelectCommand = New MySqlCommand(Query, PEG_Connection)
-                Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
+                    PEG_Connection.Open()
+                    Dim Temp_Res As Object
+                    SQL_Adapter_Def.SelectCommand = New MySqlCommand(Query, PEG_Connection)
+                    Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
 
-                Table.Item(1) = PEG.ToString
+                    Table.Item(1) = PEG.ToString
+                End Using
 
             Catch ex As Exception
                 DB2_Connection_Txt = ex.Message
@@ -120,15 +122,16 @@ Module Project_Functions
         Query = Replace(Query, "[DEM_DB]", "`" & DEM_Conn.Database & "`")
         Query = Replace(Query, "[PEG_DB]", "`" & PEG_Conn.Database & "`")
 
-        Dim PEG_Connection As New MySqlConnection(PEG_Conn.ConnectionString)
-        PEG_Connection.Open()
+        Using PEG_Connection As New MySqlConnection(PEG_Conn.ConnectionString)
+            PEG_Connection.Open()
 
-        SQL_Adapter.SelectCommand = New MySqlCommand(Query, PEG_Connection)
-        Dim SQL_Ret_Value As Object = SQL_Adapter.SelectCommand.ExecuteScalar()
+            SQL_Adapter.SelectCommand = New MySqlCommand(Query, PEG_Connection)
+            Dim SQL_Ret_Value As Object = SQL_Adapter.SelectCommand.ExecuteScalar()
 
-        PEG_Connection.Close()
+            PEG_Connection.Close()
 
-        Return If(SQL_Ret_Value Is Nothing, -1, CLng(SQL_Ret_Value))
+            Return If(SQL_Ret_Value Is Nothing OrElse IsDBNull(SQL_Ret_Value), -1, CLng(SQL_Ret_Value))
+        End Using
 
     End Function
 
@@ -137,13 +140,14 @@ Module Project_Functions
         Query = Replace(Query, "[DEM_DB]", "`" & DEM_Conn.Database & "`")
         Query = Replace(Query, "[PEG_DB]", "`" & PEG_Conn.Database & "`")
 
-        Dim PEG_Connection As New MySqlConnection(PEG_Conn.ConnectionString)
-        PEG_Connection.Open()
+        Using PEG_Connection As New MySqlConnection(PEG_Conn.ConnectionString)
+            PEG_Connection.Open()
 
-        SQL_Adapter.UpdateCommand = New MySqlCommand(Query, PEG_Connection)
-        SQL_Adapter.UpdateCommand.ExecuteNonQuery()
+            SQL_Adapter.UpdateCommand = New MySqlCommand(Query, PEG_Connection)
+            SQL_Adapter.UpdateCommand.ExecuteNonQuery()
 
-        PEG_Connection.Close()
+            PEG_Connection.Close()
+        End Using
 
     End Sub
 
@@ -154,13 +158,14 @@ Module Project_Functions
 
         Try
 
-            Dim PEG_Connection As New MySqlConnection(PEG_Conn.ConnectionString)
-            PEG_Connection.Open()
+            Using PEG_Connection As New MySqlConnection(PEG_Conn.ConnectionString)
+                PEG_Connection.Open()
 
-            SQL_Adapter.DeleteCommand = New MySqlCommand(Query, PEG_Connection)
-            SQL_Adapter.DeleteCommand.ExecuteNonQuery()
+                SQL_Adapter.DeleteCommand = New MySqlCommand(Query, PEG_Connection)
+                SQL_Adapter.DeleteCommand.ExecuteNonQuery()
 
-            PEG_Connection.Close()
+                PEG_Connection.Close()
+            End Using
 
         Catch ex As Exception
             MsgBox("Σφάλμα κατά την εκτέλεση MySQL [Delete] Query." & vbNewLine & vbNewLine & "Σφάλμα: " & ex.Message, vbExclamation, "Μήνημα Σφάλματος")

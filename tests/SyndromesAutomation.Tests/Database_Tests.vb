@@ -19,6 +19,7 @@ Public Class Database_Tests
         Main_Tests.Run(0, "update", "INSERT INTO a00 (nr01) VALUES (1), (2), (3)")
         Assert.Equal("3", Main_Tests.Run(0, "value", "SELECT COUNT(*) FROM [PEG_DB].a00"))
         Assert.Equal("-1", Main_Tests.Run(0, "value", "SELECT nr01 FROM a00 WHERE nr01 = 99"))
+        Assert.Equal("-1", Main_Tests.Run(0, "value", "SELECT MAX(nr01) FROM a00 WHERE nr01 = 99"))
     End Sub
 
     <Fact>
