@@ -42,18 +42,17 @@ Module Project_Functions
 
             Try
 
-                Dim PEG As String = "User Id=" & DB_Settings.Item(2).ToString & " ;Password=" & DB_Settings.Item(3).ToString & "; Host=" & DB_Settings.Item(0).ToString & "; Port=" & DB_Settings.Item(1).ToString & "; Database=" & DB_Settings.Item(4).ToString & "; Persist Security Info=True; Character Set=utf8;"
+                Dim PEG As String = "User Id=" & DB_Settings.Item(2) & " ;Password=" & DB_Settings.Item(3) & "; Host=" & DB_Settings.Item(0) & "; Port=" & DB_Settings.Item(1) & "; Database=" & DB_Settings.Item(4) & "; Persist Security Info=True; Character Set=utf8;"
                 Using PEG_Connection As New MySqlConnection(PEG)
                     PEG_Connection.Open()
 
-                    Dim Temp_Res As Object
                     SQL_Adapter_Def.SelectCommand = New MySqlCommand("SELECT nr01 FROM a00 LIMIT 1", PEG_Connection)
-                    Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
+                    SQL_Adapter_Def.SelectCommand.ExecuteScalar()
 
-                    Table.Item(0) = PEG.ToString
+                    Table.Item(0) = PEG
 
                     SQL_Adapter_Def.SelectCommand = New MySqlCommand("SHOW TABLES LIKE 'p07'", PEG_Connection)
-                    Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
+                    Dim Temp_Res As Object = SQL_Adapter_Def.SelectCommand.ExecuteScalar
 
                     Table.Item(3) = If(Temp_Res Is Nothing, "True", "False")
                 End Using
@@ -64,8 +63,8 @@ Module Project_Functions
 
             Try
 
-                Dim PEG As String = "User Id=" & DB_Settings.Item(2).ToString & " ;Password=" & DB_Settings.Item(3).ToString & "; Host=" & DB_Settings.Item(0).ToString & "; Port=" & DB_Settings.Item(1).ToString & "; Database=" & DB_Settings.Item(5).ToString & "; Persist Security Info=True; Character Set=utf8;"
-                Using PEG_Connection As New MySqlConnection(PEG)
+                Dim DEM As String = "User Id=" & DB_Settings.Item(2) & " ;Password=" & DB_Settings.Item(3) & "; Host=" & DB_Settings.Item(0) & "; Port=" & DB_Settings.Item(1) & "; Database=" & DB_Settings.Item(5) & "; Persist Security Info=True; Character Set=utf8;"
+                Using DEM_Connection As New MySqlConnection(DEM)
 
                     Dim Query As String = ""
 
@@ -76,12 +75,11 @@ Module Project_Functions
                             Query = "SELECT nr01 FROM m0_apografh LIMIT 1"
                     End Select
 
-                    PEG_Connection.Open()
-                    Dim Temp_Res As Object
-                    SQL_Adapter_Def.SelectCommand = New MySqlCommand(Query, PEG_Connection)
-                    Temp_Res = SQL_Adapter_Def.SelectCommand.ExecuteScalar
+                    DEM_Connection.Open()
+                    SQL_Adapter_Def.SelectCommand = New MySqlCommand(Query, DEM_Connection)
+                    SQL_Adapter_Def.SelectCommand.ExecuteScalar()
 
-                    Table.Item(1) = PEG.ToString
+                    Table.Item(1) = DEM
                 End Using
 
             Catch ex As Exception
