@@ -416,34 +416,34 @@ Module Mod_Encrypt
             Dim Output_A As String = ""
             Dim Output_B As String = ""
 
-            Dim Loop_No As Integer = Input.Length
-            Dim Loop_No_2 As Integer
+            Dim RotA_Steps As Integer = Input.Length
+            Dim RotB_Steps As Integer
 
             For Each ch As Char In Input
 
                 Output_A &= RotA_OUT(RotA_IN.IndexOf(ch))
 
-                For j As Integer = 0 To Loop_No - 1
+                For j As Integer = 0 To RotA_Steps - 1
                     RotA_OUT.Add(RotA_OUT.Item(0))
                     RotA_OUT.Remove(RotA_OUT.Item(0))
                 Next
 
-                Loop_No += 1
+                RotA_Steps += 1
 
             Next
 
-            Loop_No_2 = Loop_No
+            RotB_Steps = RotA_Steps
 
             For Each ch As Char In Output_A
 
                 Output_B &= RotB_OUT(RotB_IN.IndexOf(ch))
 
-                For j As Integer = 0 To Loop_No_2 - 1
+                For j As Integer = 0 To RotB_Steps - 1
                     RotB_OUT.Add(RotB_OUT.Item(0))
                     RotB_OUT.Remove(RotB_OUT.Item(0))
                 Next
 
-                Loop_No_2 += 2
+                RotB_Steps += 2
 
             Next
 
@@ -461,34 +461,34 @@ Module Mod_Encrypt
             Dim Output_A As String = ""
             Dim Output_B As String = ""
 
-            Dim Loop_No As Integer = Input.Length * 2
-            Dim Loop_No_2 As Integer
+            Dim RotB_Steps As Integer = Input.Length * 2
+            Dim RotA_Steps As Integer
 
             For Each ch As Char In Input
 
                 Output_B &= RotB_IN(RotB_OUT.IndexOf(ch))
 
-                For j As Integer = 0 To Loop_No - 1
+                For j As Integer = 0 To RotB_Steps - 1
                     RotB_OUT.Add(RotB_OUT.Item(0))
                     RotB_OUT.Remove(RotB_OUT.Item(0))
                 Next
 
-                Loop_No += 2
+                RotB_Steps += 2
 
             Next
 
-            Loop_No_2 = Input.Length
+            RotA_Steps = Input.Length
 
             For Each ch As Char In Output_B
 
                 Output_A &= RotA_IN(RotA_OUT.IndexOf(ch))
 
-                For j As Integer = 0 To Loop_No_2 - 1
+                For j As Integer = 0 To RotA_Steps - 1
                     RotA_OUT.Add(RotA_OUT.Item(0))
                     RotA_OUT.Remove(RotA_OUT.Item(0))
                 Next
 
-                Loop_No_2 += 1
+                RotA_Steps += 1
 
             Next
 
